@@ -1,6 +1,3 @@
-Imports QuickViewer
-Imports Trimble.TPS.Windows
-
 ' One short test a job of shared/JOBS.md, driven as a user drives Form1: its controls found by
 ' name, the map stand-in's own mouse and menu handling, boxes answered by a timer.
 Public Class JobTests
@@ -21,7 +18,7 @@ Public Class JobTests
     Private Function OpenViewer(ByVal sOverlay As String) As Form1
         Dim frm As New Form1
         frm.Show()
-        If sOverlay <> "" Then GetType(Form1).GetMethod("LoadCommandLineOverlay", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, {sOverlay})
+        GetType(Form1).GetMethod("LoadCommandLineOverlay", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(frm, {sOverlay})
         Return frm
     End Function
 
