@@ -92,11 +92,11 @@ Public Class Form1
             Exit Sub
         End If
         lblStatus.Text = "Loading:" & sFoundFile
+        ' Refresh paints the status at once, because the load that follows runs on the UI thread.
+        lblStatus.Refresh()
         If gpfrmCoordsys.tpsLoadCoordTransformer(sFoundFile, chkExpert.Checked) Then
             lblStatus.Text = "Loaded:" & sFoundFile & " OK"
         End If
-        ' Refresh paints the status at once, because the load that follows runs on the UI thread.
-        lblStatus.Refresh()
 
     End Sub
     Private Function TransformFromGridToWGS84(ByVal dX As Double, ByVal dY As Double, ByRef dLat As Double, ByRef dLng As Double) As Boolean
