@@ -10,13 +10,11 @@ Public Class frmCoordSys
     Function FindACoordSystemDat(ByVal sFolder As String) As String
         ' Only the first *.DAT file is used. When there is none, the result is "", which callers
         ' treat as no system.
-        Dim sRet As String = GetFirstFile(sFolder, "*.DAT")
-        Return sRet
+        Return GetFirstFile(sFolder, "*.DAT")
     End Function
 
     Function tpsLoadCoordTransformer(ByVal sFile As String, ByVal bReselectOption As Boolean) As Boolean
         Dim sSettings As String = ""
-        Dim bRet As Boolean = False
         ' The flag is cleared first, so a missing file, a failed load or an exception leaves
         ' conversions disabled.
         _gbCoordSytemLoaded = False
