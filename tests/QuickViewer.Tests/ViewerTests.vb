@@ -1,6 +1,6 @@
-' One short test a job of shared/JOBS.md, driven as a user drives Form1: its controls found by
+' Tests of the viewer, driven as a user drives Form1: its controls found by
 ' name, the map stand-in's own mouse and menu handling, boxes answered by a timer.
-Public Class JobTests
+Public Class ViewerTests
     Const BritishNationalGrid As String = "PROJCS[""OSGB 1936 / British National Grid"",GEOGCS[""OSGB 1936"",DATUM[""OSGB_1936"",SPHEROID[""Airy 1830"",6377563.396,299.3249646],TOWGS84[446.448,-125.157,542.06,0.15,0.247,0.842,-20.489]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""latitude_of_origin"",49],PARAMETER[""central_meridian"",-2],PARAMETER[""scale_factor"",0.9996012717],PARAMETER[""false_easting"",400000],PARAMETER[""false_northing"",-100000],UNIT[""metre"",1]]"
 
     ' A job folder: DEMAND.GRP of three points, the middle one at the centre of their extent, with
@@ -58,7 +58,7 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Sub Job1_StartShowsTheViewer()
+    Sub StartShowsTheViewer()
         Dim sTitle As String = ""
         Dim oTimer As New Timer With {.Interval = 100}
         AddHandler oTimer.Tick, Sub()
@@ -74,7 +74,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job2_OpensTheOverlayAtItsExtent()
+    Sub OpensTheOverlayAtItsExtent()
         Dim sOverlay As String = Path.Combine(MakeJobFolder(False), "DEMAND.GRP")
         Using frm As Form1 = OpenViewer(sOverlay)
             Dim dMinE, dMinN, dMaxE, dMaxN As Double
@@ -85,14 +85,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job3_StatusShowsTheExtentsAfterARedraw()
+    Sub StatusShowsTheExtentsAfterARedraw()
         Using frm As Form1 = OpenViewer(Path.Combine(MakeJobFolder(False), "DEMAND.GRP"))
             Assert.Equal("246327.339,382969.864 to 246527.339,383169.864", frm.Controls("lblStatus").Text)
         End Using
     End Sub
 
     <Fact>
-    Sub Job4_ClickSaysWhatItHits()
+    Sub ClickSaysWhatItHits()
         Using frm As Form1 = OpenViewer(Path.Combine(MakeJobFolder(False), "DEMAND.GRP"))
             Dim oSize As Drawing.Size = Map(frm).ClientSize
             ClickMap(frm, MouseButtons.Left, oSize.Width \ 2, oSize.Height \ 2)
@@ -103,7 +103,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job5_ConvertsTheMapPointToWgs84WithTheFoldersDat()
+    Sub ConvertsTheMapPointToWgs84WithTheFoldersDat()
         Using frm As Form1 = OpenViewer(Path.Combine(MakeJobFolder(True), "DEMAND.GRP"))
             Dim oSize As Drawing.Size = Map(frm).ClientSize
             ClickMap(frm, MouseButtons.Right, oSize.Width \ 2, oSize.Height \ 2)
@@ -116,7 +116,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job5_WithoutADatSaysSoAndGivesNoResult()
+    Sub WithoutADatSaysSoAndGivesNoResult()
         Using frm As Form1 = OpenViewer(Path.Combine(MakeJobFolder(False), "DEMAND.GRP"))
             Assert.Single(Answering(Sub() Map(frm).ContextMenuStrip.Items(0).PerformClick()))
             Assert.Null(Map(frm).tps_strLatLng)
@@ -126,7 +126,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job6_SystemMenuShowsAMessageThenTheOverlayDefinitions()
+    Sub SystemMenuShowsAMessageThenTheOverlayDefinitions()
         Using frm As Form1 = OpenViewer(Path.Combine(MakeJobFolder(False), "DEMAND.GRP"))
             Dim sCaptions As List(Of String) = Answering(Sub() Map(frm).ContextMenuStrip.Items(1).PerformClick())
             Assert.Equal(2, sCaptions.Count)
@@ -135,7 +135,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job7_ClickOnTheStatusCopiesIt()
+    Sub ClickOnTheStatusCopiesIt()
         Using frm As Form1 = OpenViewer(Path.Combine(MakeJobFolder(False), "DEMAND.GRP"))
             Raise(frm.Controls("lblStatus"), "OnClick", EventArgs.Empty)
             Assert.Equal(frm.Controls("lblStatus").Text, Clipboard.GetText())
@@ -143,7 +143,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job8_SavesTheVisibleDemandOverlayUnderANewName()
+    Sub SavesTheVisibleDemandOverlayUnderANewName()
         Dim sFolder As String = MakeJobFolder(False)
         Using frm As Form1 = OpenViewer(Path.Combine(sFolder, "DEMAND.GRP"))
             Dim lnkSave As LinkLabel = CType(frm.Controls("lnkSave"), LinkLabel)
@@ -155,7 +155,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job8_SavesNothingForAnEmptyNameOrAHiddenDemandOverlay()
+    Sub SavesNothingForAnEmptyNameOrAHiddenDemandOverlay()
         Dim sFolder As String = MakeJobFolder(False)
         Using frm As Form1 = OpenViewer(Path.Combine(sFolder, "DEMAND.GRP"))
             Dim lnkSave As LinkLabel = CType(frm.Controls("lnkSave"), LinkLabel)
@@ -169,7 +169,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job9_ConvertsWgs84ToGridOnceASystemIsLoaded()
+    Sub ConvertsWgs84ToGridOnceASystemIsLoaded()
         Dim frmCoord As New frmCoordSys
         Dim dX, dY As Double
         Assert.False(frmCoord.tpsConvertLL2XY(53.32221067, -4.30713211, dX, dY))
@@ -180,7 +180,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Sub Job10_ReselectWritesBackOnlySettingsOver64Characters()
+    Sub ReselectWritesBackOnlySettingsOver64Characters()
         Dim sDat As String = Path.Combine(MakeJobFolder(True), "BNG.DAT")
         Answering(Sub() Call New frmCoordSys().tpsLoadCoordTransformer(sDat, True), "", "PROJCS[""Too short to keep""]")
         Assert.Equal(BritishNationalGrid, File.ReadAllText(sDat))
